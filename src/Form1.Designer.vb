@@ -23,16 +23,19 @@ Partial Class Form1
         Text = "Ignition settings"
         ClientSize = New Size(890, 350)
 
+        ' the four rows of the two ignition maps
+        Dim angles1() As NumericUpDown = {Ign1Tps3Angle1, Ign1Tps3Angle2, Ign1Tps3Angle3, Ign1Tps3Angle4, Ign1Tps3Angle5, Ign1Tps3Angle6,
+            Ign1Tps3Angle7, Ign1Tps3Angle8, Ign1Tps3Angle9, Ign1Tps3Angle10, Ign1Tps3Angle11, Ign1Tps3Angle12}
+        Dim rpms1() As NumericUpDown = {Ign1Tps3Rpm1, Ign1Tps3Rpm2, Ign1Tps3Rpm3, Ign1Tps3Rpm4, Ign1Tps3Rpm5, Ign1Tps3Rpm6,
+            Ign1Tps3Rpm7, Ign1Tps3Rpm8, Ign1Tps3Rpm9, Ign1Tps3Rpm10, Ign1Tps3Rpm11, Ign1Tps3Rpm12}
+        Dim angles2() As NumericUpDown = {Ign2Tps3Angle1, Ign2Tps3Angle2, Ign2Tps3Angle3, Ign2Tps3Angle4, Ign2Tps3Angle5, Ign2Tps3Angle6,
+            Ign2Tps3Angle7, Ign2Tps3Angle8, Ign2Tps3Angle9, Ign2Tps3Angle10, Ign2Tps3Angle11, Ign2Tps3Angle12}
+        Dim rpms2() As NumericUpDown = {Ign2Tps3Rpm1, Ign2Tps3Rpm2, Ign2Tps3Rpm3, Ign2Tps3Rpm4, Ign2Tps3Rpm5, Ign2Tps3Rpm6,
+            Ign2Tps3Rpm7, Ign2Tps3Rpm8, Ign2Tps3Rpm9, Ign2Tps3Rpm10, Ign2Tps3Rpm11, Ign2Tps3Rpm12}
+
         ' the ranges that device_mod's scaling gives
-        SetRange(0, 6553.5D, 0.1D, StaticAngle, Ign1Tps3Angle1, Ign1Tps3Angle2, Ign1Tps3Angle3, Ign1Tps3Angle4,
-            Ign1Tps3Angle5, Ign1Tps3Angle6, Ign1Tps3Angle7, Ign1Tps3Angle8, Ign1Tps3Angle9, Ign1Tps3Angle10,
-            Ign1Tps3Angle11, Ign1Tps3Angle12, Ign2Tps3Angle1, Ign2Tps3Angle2, Ign2Tps3Angle3, Ign2Tps3Angle4,
-            Ign2Tps3Angle5, Ign2Tps3Angle6, Ign2Tps3Angle7, Ign2Tps3Angle8, Ign2Tps3Angle9, Ign2Tps3Angle10,
-            Ign2Tps3Angle11, Ign2Tps3Angle12)
-        SetRange(0, 25500, 100, RevLimit, ShiftLight, Ign1Tps3Rpm1, Ign1Tps3Rpm2, Ign1Tps3Rpm3, Ign1Tps3Rpm4,
-            Ign1Tps3Rpm5, Ign1Tps3Rpm6, Ign1Tps3Rpm7, Ign1Tps3Rpm8, Ign1Tps3Rpm9, Ign1Tps3Rpm10, Ign1Tps3Rpm11,
-            Ign1Tps3Rpm12, Ign2Tps3Rpm1, Ign2Tps3Rpm2, Ign2Tps3Rpm3, Ign2Tps3Rpm4, Ign2Tps3Rpm5, Ign2Tps3Rpm6,
-            Ign2Tps3Rpm7, Ign2Tps3Rpm8, Ign2Tps3Rpm9, Ign2Tps3Rpm10, Ign2Tps3Rpm11, Ign2Tps3Rpm12)
+        SetRange(0, 6553.5D, 0.1D, StaticAngle) : SetRange(0, 6553.5D, 0.1D, angles1) : SetRange(0, 6553.5D, 0.1D, angles2)
+        SetRange(0, 25500, 100, RevLimit, ShiftLight) : SetRange(0, 25500, 100, rpms1) : SetRange(0, 25500, 100, rpms2)
         SetRange(0, 2550, 10, DelayComp)
         SetRange(0, 255, 1, PulsesPerRev, IgnMap, IgnMap1Points, IgnMap2Points, ShiftKillTime)
         SetRange(-12.8D, 12.7D, 0.1D, Advance, Advance1, Advance2)
@@ -56,16 +59,10 @@ Partial Class Form1
         AddRow("advance 2", 590, 110, Advance2)
         AddRow("power jet", 590, 140, PowerJet1OnRpm, PowerJet1OffRpm)
         AddRow("latching stop", 590, 170, LatchingStop)
-        AddRow("ign angle #1", 10, 210, Ign1Tps3Angle1, Ign1Tps3Angle2, Ign1Tps3Angle3, Ign1Tps3Angle4,
-            Ign1Tps3Angle5, Ign1Tps3Angle6, Ign1Tps3Angle7, Ign1Tps3Angle8, Ign1Tps3Angle9, Ign1Tps3Angle10,
-            Ign1Tps3Angle11, Ign1Tps3Angle12)
-        AddRow("ign rev #1", 10, 240, Ign1Tps3Rpm1, Ign1Tps3Rpm2, Ign1Tps3Rpm3, Ign1Tps3Rpm4, Ign1Tps3Rpm5,
-            Ign1Tps3Rpm6, Ign1Tps3Rpm7, Ign1Tps3Rpm8, Ign1Tps3Rpm9, Ign1Tps3Rpm10, Ign1Tps3Rpm11, Ign1Tps3Rpm12)
-        AddRow("ign angle #2", 10, 280, Ign2Tps3Angle1, Ign2Tps3Angle2, Ign2Tps3Angle3, Ign2Tps3Angle4,
-            Ign2Tps3Angle5, Ign2Tps3Angle6, Ign2Tps3Angle7, Ign2Tps3Angle8, Ign2Tps3Angle9, Ign2Tps3Angle10,
-            Ign2Tps3Angle11, Ign2Tps3Angle12)
-        AddRow("ign rev #2", 10, 310, Ign2Tps3Rpm1, Ign2Tps3Rpm2, Ign2Tps3Rpm3, Ign2Tps3Rpm4, Ign2Tps3Rpm5,
-            Ign2Tps3Rpm6, Ign2Tps3Rpm7, Ign2Tps3Rpm8, Ign2Tps3Rpm9, Ign2Tps3Rpm10, Ign2Tps3Rpm11, Ign2Tps3Rpm12)
+        AddRow("ign angle #1", 10, 210, angles1)
+        AddRow("ign rev #1", 10, 240, rpms1)
+        AddRow("ign angle #2", 10, 280, angles2)
+        AddRow("ign rev #2", 10, 310, rpms2)
     End Sub
 
     ' minimum, maximum and step of the boxes; a step below 1 shows one decimal
