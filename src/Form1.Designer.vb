@@ -35,11 +35,10 @@ Partial Class Form1
 
         ' the ranges that device_mod's scaling gives
         SetRange(0, 6553.5D, 0.1D, StaticAngle) : SetRange(0, 6553.5D, 0.1D, angles1) : SetRange(0, 6553.5D, 0.1D, angles2)
-        SetRange(0, 25500, 100, RevLimit, ShiftLight) : SetRange(0, 25500, 100, rpms1) : SetRange(0, 25500, 100, rpms2)
+        SetRange(0, 25500, 100, RevLimit, ShiftLight, PowerJet1OnRpm, PowerJet1OffRpm) : SetRange(0, 25500, 100, rpms1) : SetRange(0, 25500, 100, rpms2)
         SetRange(0, 2550, 10, DelayComp)
         SetRange(0, 255, 1, PulsesPerRev, IgnMap, IgnMap1Points, IgnMap2Points, ShiftKillTime)
         SetRange(-12.8D, 12.7D, 0.1D, Advance, Advance1, Advance2)
-        SetRange(0, 12700, 100, PowerJet1OnRpm, PowerJet1OffRpm)
 
         AddRow("port", 10, 12, PortName, ReadButton, WriteButton)
         PortName.Width = 190 : ReadButton.Left = 300 : WriteButton.Left = 364

@@ -177,8 +177,8 @@ Module device_mod
         StringOut += "15: " + strTemp + " <advance 2>" + vbCrLf
 
         ' powerjet on/off
-        strTemp = CStr(Func_mod.ConvertStrToSignedDec(StringIn.Substring(248, 2)) * 100)
-        strTemp2 = CStr(Func_mod.ConvertStrToSignedDec(StringIn.Substring(250, 2)) * 100)
+        strTemp = CStr(Func_mod.ConvertStrToDec(StringIn.Substring(248, 2)) * 100)
+        strTemp2 = CStr(Func_mod.ConvertStrToDec(StringIn.Substring(250, 2)) * 100)
         ' Power jet bytes are in 100 rpm units, the same as the packer's /100.
         StringOut += "16: " + strTemp + " " + strTemp2 + " <power jet>" + vbCrLf
 

@@ -24,11 +24,14 @@ Public Class DeviceTests
         Assert.Contains("13: -2.5 <advance>", decoded)
         Assert.Contains("16: 8000 11000 <power jet>", decoded)
         Assert.Contains("17: 1 <latching stop>", decoded)
+        ' power jet bytes are unsigned: 0x82 is 13000 rpm
+        Assert.Contains("16: 13000 11000 <power jet>", ConvertAvrEepDataToString(sample.Substring(4, 248) + "82" + sample.Substring(254)))
     End Sub
 
     <Fact>
     Public Sub ShowThenCollectGivesTheSameValues()
-        avrDataString = decoded
+        Dim shown As String = decoded.Replace("16: 8000 ", "16: 13000 ") ' a power jet rpm above 127 x 100
+        avrDataString = shown
         NoMessageBox(AddressOf ShowDataString)
         With My.Forms.Form1
             Assert.Equal(12.5D, .StaticAngle.Value)
@@ -39,7 +42,7 @@ Public Class DeviceTests
             Assert.False(.IgnMapSw.Checked)
         End With
         CollectData()
-        Assert.Equal(Values(decoded), Values(avrDataString))
+        Assert.Equal(Values(shown), Values(avrDataString))
     End Sub
 
     ' the sample holds 16-bit angles low byte first (280 as 18 01) and negative advances as their
