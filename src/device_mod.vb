@@ -520,15 +520,15 @@ Module device_mod
         avrDataString += "10: " + TempString + " <kill time>" + vbCrLf
 
         '= smart shift
-        TempString = CStr(0)
+        TempString = "0"
         ' Check boxes are written as 0 or 1 so the packer can convert this text straight to a
         ' byte.
-        If Form1.SmartShift.Checked = True Then TempString = CStr(1)
+        If Form1.SmartShift.Checked = True Then TempString = "1"
         avrDataString += "11: " + TempString + " <smart shift>" + vbCrLf
 
         '= ignition switch
-        TempString = CStr(0)
-        If Form1.IgnMapSw.Checked = True Then TempString = CStr(1)
+        TempString = "0"
+        If Form1.IgnMapSw.Checked = True Then TempString = "1"
         avrDataString += "12: " + TempString + " <ign sw>" + vbCrLf
 
         '= advance
@@ -549,8 +549,8 @@ Module device_mod
         avrDataString += "16: " + TempString + " " + TempString2 + " <power jet>" + vbCrLf
 
         '= latching stop
-        TempString = CStr(0)
-        If Form1.LatchingStop.Checked = True Then TempString = CStr(1)
+        TempString = "0"
+        If Form1.LatchingStop.Checked = True Then TempString = "1"
         avrDataString += "17: " + TempString + " <latching stop>" + vbCrLf
 
     End Sub
