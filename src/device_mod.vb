@@ -558,7 +558,7 @@ Module device_mod
     ' convert the common string to eep size data array 
     Public Sub ConvertAvrStringToEepData(ByRef dataString As String)
 
-        ' Packs the tagged text into dataArray using this layout:
+        ' Packs the tagged text into dataArray, in the byte layout set out below.
         Dim TempString As String
         Dim stringsize As UInt32
         Dim StartAddress As UInt32
