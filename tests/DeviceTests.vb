@@ -1,4 +1,4 @@
-' device_mod's jobs on the sample EEPROM: decode, show then collect, pack, and its error paths.
+' device_mod on the sample EEPROM: decode, show then collect, pack, and its error paths.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)> ' one avrDataString, one dataArray
 
 Public Class DeviceTests
